@@ -7,6 +7,7 @@ Public Class Menu
 
     'El Diseñador de Web Forms requiere esta llamada.
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+        Dim configurationAppSettings As System.Configuration.AppSettingsReader = New System.Configuration.AppSettingsReader
         Me.SCAhorro = New System.Data.SqlClient.SqlConnection
         Me.SCMAhorro = New System.Data.SqlClient.SqlCommand
         Me.SDAMovimientos = New System.Data.SqlClient.SqlDataAdapter
@@ -16,8 +17,7 @@ Public Class Menu
         '
         'SCAhorro
         '
-        Me.SCAhorro.ConnectionString = "workstation id=WORKSTATION1;packet size=4096;user id=<db-user>;data source=dbserver.ex" & _
-        "ample;persist security info=True;initial catalog=AHORRO;password=<db-password>"
+        Me.SCAhorro.ConnectionString = CType(configurationAppSettings.GetValue("SCAhorro.ConnectionString", GetType(System.String)), String)
         '
         'SCMAhorro
         '
