@@ -162,6 +162,7 @@ Public Class Nombres
     Protected WithEvents SqlSelectCommand3 As System.Data.SqlClient.SqlCommand
     Protected WithEvents DsMovAdmin1 As FondoAhorro.DSMovAdmin
     Protected WithEvents LblAccion2 As System.Web.UI.WebControls.Label
+    Protected WithEvents ICmdSalir As System.Web.UI.WebControls.ImageButton
 
     'NOTA: el Diseñador de Web Forms requiere el siguiente marcador de posición
     'No se debe eliminar o mover.
@@ -255,7 +256,7 @@ Public Class Nombres
         End With
     End Sub
 
-    Private Sub TXTDEPOSITOS_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TXTDEPOSITOS_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TxtDepositos.TextChanged
         Dim error1 As Integer = 0
 
         With Me
@@ -279,11 +280,11 @@ Public Class Nombres
                 If error1 = 1 Then
                     .lblnota2.text = "DATOS DALTANTES..." & .lblnota2.text
                 Else
-                    Dim newsalin As Double = CDbl(Val(Me.TxtSalIni.Text)) + CDbl(Val(Me.TxtDepositos.Text)) - CDbl(Val(Me.TxtRetiros.Text))
+                    Dim newsalin As Double = CDbl(Me.TxtSalIni.Text) + CDbl(Me.TxtDepositos.Text) - CDbl(Me.TxtRetiros.Text)
                     If Val(.TxtQuincena.Text) < 4 Then
-                        .TxtInteres.Text = Val(.TxtSalIni.Text) / 100 * 5.9 / 360 * 14
+                        .TxtInteres.Text = CDbl(.TxtSalIni.Text) / 100 * 5.9 / 360 * 14
                     Else
-                        .TxtInteres.Text = Val(.TxtSalIni.Text) / 100 * 6.5 / 360 * 14
+                        .TxtInteres.Text = CDbl(.TxtSalIni.Text) / 100 * 6.5 / 360 * 14
                     End If
                     .TxtSalFin.Text = CDbl(Val(newsalin)) + CDbl(Val(Me.TxtInteres.Text))
                     .TxtInteres.Text = Format(Val(.TxtInteres.Text), "C")
@@ -773,7 +774,7 @@ Public Class Nombres
         End With
     End Sub
 
-    Private Sub ICmdSalir_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs)
+    Private Sub ICmdSalir_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles ICmdSalir.Click
         Dim csname1 As String = "clientScript"
         Dim js As String = "<script LANGUAJE=JavaScript> window.close();</script>"
         If Not (IsClientScriptBlockRegistered(csname1)) Then
