@@ -677,7 +677,7 @@ Public Class Nombres
                             .SCMAhorro.Parameters.Clear()
                             .SCMAhorro.CommandText = "SELECT MAX(QUINCENA) FROM MOVIMIENTOS WHERE CUENTA=@CTA"
                             .SCMAhorro.Parameters.Add("@CTA", SqlDbType.Int).Value = Val(.TxtNoCuenta.Text)
-                            quin = .SCMAhorro.ExecuteScalar
+                            quin = Val(.SCMAhorro.ExecuteScalar.ToString)
 
                             'Cargar siguiente quincena para actualizar movimientos
                             If quin < 24 Then
@@ -817,7 +817,7 @@ Public Class Nombres
                 .SCMAhorro.Parameters.Clear()
                 .SCMAhorro.CommandText = "SELECT MAX(QUINCENA) FROM MOVIMIENTOS WHERE CUENTA=@CTA"
                 .SCMAhorro.Parameters.Add("@CTA", SqlDbType.Int).Value = Val(.TxtNoCuenta.Text)
-                quin = .SCMAhorro.ExecuteScalar
+                quin = Val(.SCMAhorro.ExecuteScalar.ToString)
 
                 If quin < 24 Then
                     .DsPeriodos1.Clear()
