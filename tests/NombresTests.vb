@@ -9,31 +9,10 @@ Public Class NombresTests
         b.Open("Nombres.aspx")
     End Sub
 
-    ' New saver (Nuevo, then Guardar); returns the account that the panel offered.
-    Private Function AddSaver(name As String, Optional nip As String = "1234") As String
-        b.Click("ICmdNuevo")
-        Dim account = b.Value("TxtCuenta")
-        If account = "" Then account = "1" ' the page offers none while there is no saver
-        b.Click("ICmdGNombres", "TxtNombre", name, "TxtCuenta", account, "TxtNIP", nip)
-        Return account
-    End Function
-
-    Private Sub SelectSaver(name As String)
-        b.Click("ICmdBuscar", "TxtNombreBus", name)
-        b.Follow("DG1", name, "Seleccionar")
-    End Sub
-
-    ' Chooses the fortnight, enters the deposits as a user does (the box posts back) and saves.
-    Private Sub Capture(fortnight As Integer, deposits As String)
-        b.Follow("DGPeriodo", fortnight.ToString(), "Capturar")
-        b.Post("__EVENTTARGET", "TxtDepositos", "TxtDepositos", deposits)
-        b.Click("ICmdGuardar")
-    End Sub
-
     <Fact>
     Public Sub ListsSaversByAccountAndPages()
         For i = 1 To 11
-            AddSaver("PAGINA " & i.ToString("00"))
+            b.AddSaver("PAGINA " & i.ToString("00"))
         Next
         b.Open("Nombres.aspx")
         Dim first = b.Cells("DG1", 2).Select(AddressOf Integer.Parse).ToList()
@@ -50,7 +29,7 @@ Public Class NombresTests
 
     <Fact>
     Public Sub SearchesByPartOfTheName()
-        AddSaver("ZOILA BUSQUEDA")
+        b.AddSaver("ZOILA BUSQUEDA")
         b.Click("ICmdBuscar", "TxtNombreBus", "busq")
         Assert.Equal({"ZOILA BUSQUEDA"}, b.Cells("DG1", 1))
 
@@ -64,7 +43,7 @@ Public Class NombresTests
 
     <Fact>
     Public Sub AddsANewSaverWithTheNextAccount()
-        Dim taken = AddSaver("ANA NUEVA")
+        Dim taken = b.AddSaver("ANA NUEVA")
         b.Click("ICmdNuevo")
         Assert.Equal(CStr(CInt(taken) + 1), b.Value("TxtCuenta"))
 
@@ -81,27 +60,27 @@ Public Class NombresTests
 
     <Fact>
     Public Sub SelectingASaverShowsMovementsAndTheFortnightsLeft()
-        AddSaver("CARLA SELECCION")
-        SelectSaver("CARLA SELECCION")
+        b.AddSaver("CARLA SELECCION")
+        b.SelectSaver("CARLA SELECCION")
         Assert.Equal("CARLA SELECCION", b.Text("LblNombre"))
         Assert.Equal("NO EXISTE NINGUN MOVIMIENTO DE ESTA CUENTA", b.Text("LblNota2"))
         Assert.Equal(Enumerable.Range(1, 24).Select(Function(q) q.ToString()), b.Cells("DGPeriodo", 2))
 
-        Capture(7, "10")
-        Capture(9, "10")
+        b.Capture(7, "10")
+        b.Capture(9, "10")
         b.Open("Nombres.aspx")
-        SelectSaver("CARLA SELECCION")
+        b.SelectSaver("CARLA SELECCION")
         Assert.Equal({"7", "9"}, b.Cells("DGMovimientos", 0))
         Assert.Equal(Enumerable.Range(10, 15).Select(Function(q) q.ToString()), b.Cells("DGPeriodo", 2))
     End Sub
 
     <Fact>
     Public Sub ChoosingAFortnightOpensWithThePreviousFinalBalance()
-        AddSaver("DORA QUINCENA")
-        SelectSaver("DORA QUINCENA")
+        b.AddSaver("DORA QUINCENA")
+        b.SelectSaver("DORA QUINCENA")
         b.Follow("DGPeriodo", "4", "Capturar")
         Assert.Equal("$0.00", b.Value("TxtSalIni"))
-        Capture(4, "1000")
+        b.Capture(4, "1000")
         b.Follow("DGPeriodo", "5", "Capturar")
         Assert.Equal("1A MARZO", b.Text("LblPeriodoTit"))
         Assert.Equal("$1,000.00", b.Value("TxtSalIni"))
@@ -109,15 +88,15 @@ Public Class NombresTests
 
     <Fact>
     Public Sub DepositsComputeInterestAndFinalBalance()
-        AddSaver("ELSA INTERES")
-        SelectSaver("ELSA INTERES")
-        Capture(2, "1000")
+        b.AddSaver("ELSA INTERES")
+        b.SelectSaver("ELSA INTERES")
+        b.Capture(2, "1000")
         b.Follow("DGPeriodo", "3", "Capturar")
         b.Post("__EVENTTARGET", "TxtDepositos", "TxtDepositos", "0")
         Assert.Equal("$2.29", b.Value("TxtInteres"))
         Assert.Equal("$1,002.29", b.Value("TxtSalFin"))
 
-        Capture(4, "1000")
+        b.Capture(4, "1000")
         b.Follow("DGPeriodo", "5", "Capturar")
         b.Post("__EVENTTARGET", "TxtDepositos", "TxtDepositos", "100", "TxtRetiros", "$0.00")
         Assert.Equal("$2.53", b.Value("TxtInteres"))
@@ -129,13 +108,13 @@ Public Class NombresTests
 
     <Fact>
     Public Sub SavesAMovement()
-        AddSaver("FELIPE GUARDA")
-        SelectSaver("FELIPE GUARDA")
+        b.AddSaver("FELIPE GUARDA")
+        b.SelectSaver("FELIPE GUARDA")
         b.Follow("DGPeriodo", "6", "Capturar")
         b.Click("ICmdGuardar", "TxtRetiros", "diez")
         Assert.Equal("DATOS INVALIDOS EN...<p>RETIROS</p>", b.Text("LblNota2"))
 
-        Capture(6, "250")
+        b.Capture(6, "250")
         Assert.Equal("", b.Text("LblError"))
         Assert.Equal({"6"}, b.Cells("DGMovimientos", 0))
         Assert.Equal({"2A MARZO"}, b.Cells("DGMovimientos", 1))
@@ -145,10 +124,10 @@ Public Class NombresTests
 
     <Fact>
     Public Sub DeletesAMovement()
-        AddSaver("GLORIA BORRA")
-        SelectSaver("GLORIA BORRA")
-        Capture(1, "100")
-        Capture(2, "100")
+        b.AddSaver("GLORIA BORRA")
+        b.SelectSaver("GLORIA BORRA")
+        b.Capture(1, "100")
+        b.Capture(2, "100")
         b.Follow("DGMovimientos", "2", "Eliminar")
         Assert.Equal({"1"}, b.Cells("DGMovimientos", 0))
         Assert.Equal("2", b.Cells("DGPeriodo", 2)(0))
@@ -158,14 +137,14 @@ Public Class NombresTests
         Assert.Equal("NO EXISTE NINGUN MOVIMIENTO DE ESTA CUENTA", b.Text("LblNota2"))
         Assert.Equal(24, b.Cells("DGPeriodo", 2).Count)
         b.Open("Nombres.aspx")
-        SelectSaver("GLORIA BORRA")
+        b.SelectSaver("GLORIA BORRA")
         Assert.Empty(b.Cells("DGMovimientos", 0))
     End Sub
 
     <Fact>
     Public Sub ChangesNameAndNIP()
-        AddSaver("HUGO NIP", "1111")
-        SelectSaver("HUGO NIP")
+        b.AddSaver("HUGO NIP", "1111")
+        b.SelectSaver("HUGO NIP")
         b.Post("CmdCambiarNIP", "Cambiar nombre y NIP")
         Assert.Equal("HUGO NIP", b.Value("TxtNombreNIP"))
         Assert.Equal("1111", b.Value("TxtNewNIP"))
