@@ -1,16 +1,8 @@
-'Conjunto de datos tipado DSMovAdmin: la tabla MOVIMIENTOS que llena SDAMovAdmin.
+'Conjunto de datos tipado DSMovAdmin: la tabla MOVIMIENTOS de DSMovimientos, con la QUINCENA que llena SDAMovAdmin.
 Public Class DSMovAdmin
-    Inherits System.Data.DataSet
+    Inherits DSMovimientos
 
     Public Sub New()
-        With Me.Tables.Add("MOVIMIENTOS").Columns
-            .Add("PERIODO", GetType(System.String))
-            .Add("IMP_INI", GetType(System.Decimal))
-            .Add("RETIROS", GetType(System.Decimal))
-            .Add("DEPOSITOS", GetType(System.Decimal))
-            .Add("INTERES", GetType(System.Decimal))
-            .Add("IMP_FIN", GetType(System.Decimal))
-            .Add("QUINCENA", GetType(System.Int32))
-        End With
+        Me.Tables(0).Columns.Add("QUINCENA", GetType(System.Int32))
     End Sub
 End Class
