@@ -64,11 +64,9 @@ def column_type(values):
     value = next((v for v in values if v is not None), None)
     if isinstance(value, decimal.Decimal):
         return b"\x6e\x08"
-    if isinstance(value, float):
-        return b"\x6d\x08"
     if isinstance(value, str):
         return b"\xe7" + struct.pack("<H", 8000) + COLLATION
-    return b"\x26\x08" if any(isinstance(v, int) and not -2**31 <= v < 2**31 for v in values) else b"\x26\x04"
+    return b"\x26\x04"
 
 
 def column_value(kind, value):
@@ -77,8 +75,6 @@ def column_value(kind, value):
     if kind[0] == 0x6E:
         units = int((decimal.Decimal(value) * 10000).to_integral_value(decimal.ROUND_HALF_UP))
         return b"\x08" + struct.pack("<iI", units >> 32, units & 0xFFFFFFFF)
-    if kind[0] == 0x6D:
-        return b"\x08" + struct.pack("<d", value)
     if kind[0] == 0xE7:
         data = str(value).encode("utf-16-le")
         return struct.pack("<H", len(data)) + data
@@ -114,7 +110,7 @@ def read_type_value(data, pos):
     """One RPC parameter's TYPE_INFO and value, as a Python value, and the next position."""
     kind = data[pos]
     pos += 1
-    if kind in (0x26, 0x6E, 0x6D, 0x68):
+    if kind in (0x26, 0x6E):
         pos += 1
         size = data[pos]
         raw = data[pos + 1:pos + 1 + size]
@@ -122,23 +118,17 @@ def read_type_value(data, pos):
         if size == 0:
             return None, pos
         if kind == 0x6E:
-            if size == 8:
-                high, low = struct.unpack("<iI", raw)
-                units = high << 32 | low
-            else:
-                units = struct.unpack("<i", raw)[0]
-            return decimal.Decimal(units) / 10000, pos
-        if kind == 0x6D:
-            return struct.unpack("<d" if size == 8 else "<f", raw)[0], pos
-        return int.from_bytes(raw, "little", signed=kind == 0x26), pos
-    if kind in (0xA7, 0xAF, 0xE7, 0xEF):
+            high, low = struct.unpack("<iI", raw)
+            return decimal.Decimal(high << 32 | low) / 10000, pos
+        return int.from_bytes(raw, "little", signed=True), pos
+    if kind in (0xA7, 0xE7):
         pos += 2 + 5
         size = struct.unpack_from("<H", data, pos)[0]
         pos += 2
         if size == 0xFFFF:
             return None, pos
         raw = data[pos:pos + size]
-        return raw.decode("utf-16-le" if kind in (0xE7, 0xEF) else "cp1252"), pos + size
+        return raw.decode("utf-16-le" if kind == 0xE7 else "cp1252"), pos + size
     raise ValueError("parameter type 0x%02X is not supported" % kind)
 
 
@@ -214,8 +204,6 @@ class Handler(socketserver.BaseRequestHandler):
                     self.send(run(data[struct.unpack_from("<I", data)[0]:].decode("utf-16-le"), {}, False))
                 elif kind == 0x03:
                     self.send(rpc(data))
-                elif kind == 0x06:
-                    self.send(done(0xFD, 0x20))
         except ConnectionError:
             pass
 
