@@ -16,10 +16,18 @@ Public Module AdminPage
         b.Follow("DG1", name, "Seleccionar")
     End Sub
 
-    ' Chooses the fortnight, enters the deposits as a user does (the box posts back) and saves.
-    <Extension> Public Sub Capture(b As Browser, fortnight As Integer, deposits As String)
+    <Extension> Public Sub ChooseFortnight(b As Browser, fortnight As Integer)
         b.Follow("DGPeriodo", fortnight.ToString(), "Capturar")
+    End Sub
+
+    ' Types the deposits as a user does: the box posts back when it changes.
+    <Extension> Public Sub EnterDeposits(b As Browser, deposits As String)
         b.Post("__EVENTTARGET", "TxtDepositos", "TxtDepositos", deposits)
+    End Sub
+
+    <Extension> Public Sub Capture(b As Browser, fortnight As Integer, deposits As String)
+        b.ChooseFortnight(fortnight)
+        b.EnterDeposits(deposits)
         b.Click("ICmdGuardar")
     End Sub
 End Module

@@ -78,10 +78,10 @@ Public Class NombresTests
     Public Sub ChoosingAFortnightOpensWithThePreviousFinalBalance()
         b.AddSaver("DORA QUINCENA")
         b.SelectSaver("DORA QUINCENA")
-        b.Follow("DGPeriodo", "4", "Capturar")
+        b.ChooseFortnight(4)
         Assert.Equal("$0.00", b.Value("TxtSalIni"))
         b.Capture(4, "1000")
-        b.Follow("DGPeriodo", "5", "Capturar")
+        b.ChooseFortnight(5)
         Assert.Equal("1A MARZO", b.Text("LblPeriodoTit"))
         Assert.Equal("$1,000.00", b.Value("TxtSalIni"))
     End Sub
@@ -91,18 +91,18 @@ Public Class NombresTests
         b.AddSaver("ELSA INTERES")
         b.SelectSaver("ELSA INTERES")
         b.Capture(2, "1000")
-        b.Follow("DGPeriodo", "3", "Capturar")
-        b.Post("__EVENTTARGET", "TxtDepositos", "TxtDepositos", "0")
+        b.ChooseFortnight(3)
+        b.EnterDeposits("0")
         Assert.Equal("$2.29", b.Value("TxtInteres"))
         Assert.Equal("$1,002.29", b.Value("TxtSalFin"))
 
         b.Capture(4, "1000")
-        b.Follow("DGPeriodo", "5", "Capturar")
-        b.Post("__EVENTTARGET", "TxtDepositos", "TxtDepositos", "100", "TxtRetiros", "$0.00")
+        b.ChooseFortnight(5)
+        b.EnterDeposits("100")
         Assert.Equal("$2.53", b.Value("TxtInteres"))
         Assert.Equal("$1,102.53", b.Value("TxtSalFin"))
 
-        b.Post("__EVENTTARGET", "TxtDepositos", "TxtDepositos", "cien")
+        b.EnterDeposits("cien")
         Assert.Equal("DATOS DALTANTES...<P>DEPOSITO</P>", b.Text("LblNota2"))
     End Sub
 
@@ -110,7 +110,7 @@ Public Class NombresTests
     Public Sub SavesAMovement()
         b.AddSaver("FELIPE GUARDA")
         b.SelectSaver("FELIPE GUARDA")
-        b.Follow("DGPeriodo", "6", "Capturar")
+        b.ChooseFortnight(6)
         b.Click("ICmdGuardar", "TxtRetiros", "diez")
         Assert.Equal("DATOS INVALIDOS EN...<p>RETIROS</p>", b.Text("LblNota2"))
 
