@@ -626,7 +626,7 @@ Public Class Nombres
 
                         .SCAhorro.Open()
 
-                        While update <= 0
+                        If update <= 0 Then
                             .SCMAhorro.CommandText = ""
                             .SCMAhorro.Parameters.Clear()
                             .SCMAhorro.CommandText = "UPDATE NOMBRES SET NIP = @NIP, Nombre = @Nombre WHERE CUENTA = @Cuenta"
@@ -634,7 +634,7 @@ Public Class Nombres
                             .SCMAhorro.Parameters.Add("@Nombre", SqlDbType.VarChar).Value = .TxtNombreNIP.Text.Trim
                             .SCMAhorro.Parameters.Add("@Cuenta", SqlDbType.Int).Value = Val(.TxtNoCuenta.Text)
                             update = .SCMAhorro.ExecuteNonQuery
-                        End While
+                        End If
 
                         If update > 0 Then
                             Dim quin As Integer = 0
@@ -793,14 +793,14 @@ Public Class Nombres
                 sel = e.Item.ItemIndex
                 Elimino = sel
                 .SCAhorro.Open()
-                While Elimino2 <= 0
+                If Elimino2 <= 0 Then
                     .SCMAhorro.CommandText = ""
                     .SCMAhorro.Parameters.Clear()
                     .SCMAhorro.CommandText = "DELETE MOVIMIENTOS WHERE CUENTA = @Cuenta AND QUINCENA = @Quin"
                     .SCMAhorro.Parameters.Add("@Cuenta", SqlDbType.Int).Value = Val(.TxtNoCuenta.Text)
                     .SCMAhorro.Parameters.Add("@Quin", SqlDbType.Int).Value = Val(.DGMovimientos.Items(sel).Cells(0).Text)
                     Elimino2 = .SCMAhorro.ExecuteNonQuery
-                End While
+                End If
 
                 .DsMovAdmin1.Clear()
                 .SDAMovAdmin.SelectCommand.Parameters("@Cuenta").Value = Val(.TxtNoCuenta.Text)

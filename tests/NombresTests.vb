@@ -128,9 +128,13 @@ Public Class NombresTests
         b.SelectSaver("GLORIA BORRA")
         b.Capture(1, "100")
         b.Capture(2, "100")
+        Dim shown = b.Html
         b.Follow("DGMovimientos", "2", "Eliminar")
         Assert.Equal({"1"}, b.Cells("DGMovimientos", 0))
         Assert.Equal("2", b.Cells("DGPeriodo", 2)(0))
+        b.Html = shown ' the same delete once more, as a second click on the page already shown
+        b.Follow("DGMovimientos", "2", "Eliminar")
+        Assert.Equal({"1"}, b.Cells("DGMovimientos", 0))
 
         b.Follow("DGMovimientos", "1", "Eliminar")
         Assert.Equal("", b.Text("LblError"))
