@@ -62,6 +62,8 @@ Public Class Login
                 End If
             Catch ex As Exception
                 .LblError.Text = ex.ToString
+            Finally
+                .SCAhorro.Close()
             End Try
         End With
     End Sub

@@ -191,6 +191,8 @@ Public Class Nombres
                     .SCAhorro.Close()
                 Catch ex As Exception
                     .LblError.Text = ex.ToString
+                Finally
+                    .SCAhorro.Close()
                 End Try
             End With
         End If
@@ -252,6 +254,8 @@ Public Class Nombres
                 .CmdCambiarNIP.Visible = True
             Catch ex As Exception
                 .lblerror.Text = ex.ToString
+            Finally
+                .SCAhorro.Close()
             End Try
         End With
     End Sub
@@ -386,6 +390,8 @@ Public Class Nombres
                 End If
             Catch ex As Exception
                 .LblError.Text = ex.ToString
+            Finally
+                .SCAhorro.Close()
             End Try
         End With
     End Sub
@@ -442,6 +448,8 @@ Public Class Nombres
                 .SCAhorro.Close()
             Catch ex As Exception
                 .LblError.Text = ex.ToString
+            Finally
+                .SCAhorro.Close()
             End Try
         End With
     End Sub
@@ -496,6 +504,8 @@ Public Class Nombres
                 End If
             Catch ex As Exception
                 .LblError.Text = ex.ToString
+            Finally
+                .SCAhorro.Close()
             End Try
         End With
     End Sub
@@ -533,6 +543,8 @@ Public Class Nombres
                 .SCAhorro.Close()
             Catch ex As Exception
                 .LblError.Text = ""
+            Finally
+                .SCAhorro.Close()
             End Try
         End With
     End Sub
@@ -606,6 +618,8 @@ Public Class Nombres
                 End If
             Catch ex As Exception
                 .LblError.Text = ex.ToString
+            Finally
+                .SCAhorro.Close()
             End Try
         End With
     End Sub
@@ -705,6 +719,8 @@ Public Class Nombres
 
             Catch ex As Exception
                 .LblError.Text = ex.ToString
+            Finally
+                .SCAhorro.Close()
             End Try
         End With
     End Sub
@@ -739,6 +755,8 @@ Public Class Nombres
 
             Catch ex As Exception
                 .LblError.Text = ex.ToString
+            Finally
+                .SCAhorro.Close()
             End Try
         End With
     End Sub
@@ -770,6 +788,8 @@ Public Class Nombres
                 .SCAhorro.Close()
             Catch ex As Exception
                 .LblError.text = ex.ToString
+            Finally
+                .SCAhorro.Close()
             End Try
         End With
     End Sub
@@ -831,6 +851,8 @@ Public Class Nombres
                 .SCAhorro.Close()
             Catch ex As Exception
                 .LblError.Text = ex.ToString
+            Finally
+                .SCAhorro.Close()
             End Try
         End With
     End Sub

@@ -108,6 +108,8 @@ Public Class Menu
 
             Catch ex As Exception
                 LblError.Text = ex.ToString
+            Finally
+                SCAhorro.Close()
             End Try
 
         End If
