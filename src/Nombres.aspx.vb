@@ -542,7 +542,7 @@ Public Class Nombres
                 End If
                 .SCAhorro.Close()
             Catch ex As Exception
-                .LblError.Text = ""
+                .LblError.Text = ex.ToString
             Finally
                 .SCAhorro.Close()
             End Try
