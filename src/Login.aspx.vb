@@ -51,7 +51,6 @@ Public Class Login
                     .SCMAhorro.Parameters.Add("@Cuenta", SqlDbType.Int).Value = Val(.TxtCuenta.Text)
                     .SCMAhorro.Parameters.Add("@NIP", SqlDbType.VarChar).Value = .TxtNIP.Text.Trim
                     existe = .SCMAhorro.ExecuteScalar
-                    .SCAhorro.Close()
 
                     If existe > 0 Then
                         Session.Item("XCUENTA") = CInt(Val(.TxtCuenta.Text))
