@@ -203,9 +203,9 @@ Public Class Nombres
 
         With Me
             Try
-                .lblerror.Text = ""
-                .lblnota.text = ""
-                .lblnota2.text = ""
+                .LblError.Text = ""
+                .LblNota.Text = ""
+                .LblNota2.Text = ""
                 .DGPeriodo.Visible = False
                 .PnlDatos.Visible = False
                 .PnlNuevo.Visible = False
@@ -222,7 +222,7 @@ Public Class Nombres
                 .DGMovimientos.DataBind()
 
                 .LblNombre.Visible = True
-                .lblnombre.text = .dg1.selecteditem.cells(1).Text.ToString
+                .LblNombre.Text = .DG1.SelectedItem.Cells(1).Text.ToString
 
                 'Carga la siguiente quincena
                 If .DGMovimientos.Items.Count > 0 Then
@@ -236,7 +236,7 @@ Public Class Nombres
                 Else
                     .DGMovimientos.Visible = False
                     quin = 0
-                    .lblnota2.text = "NO EXISTE NINGUN MOVIMIENTO DE ESTA CUENTA"
+                    .LblNota2.Text = "NO EXISTE NINGUN MOVIMIENTO DE ESTA CUENTA"
                 End If
 
                 If quin < 24 Then
@@ -253,14 +253,14 @@ Public Class Nombres
                 .SCAhorro.Close()
                 .CmdCambiarNIP.Visible = True
             Catch ex As Exception
-                .lblerror.Text = ex.ToString
+                .LblError.Text = ex.ToString
             Finally
                 .SCAhorro.Close()
             End Try
         End With
     End Sub
 
-    Private Sub TXTDEPOSITOS_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TxtDepositos.TextChanged
+    Private Sub TxtDepositos_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TxtDepositos.TextChanged
         Dim error1 As Integer = 0
 
         With Me
@@ -269,20 +269,20 @@ Public Class Nombres
                 .LblNota.Text = ""
                 .LblNota2.Text = ""
                 If IsNumeric(.TxtSalIni.Text) = False Then
-                    .lblnota2.text = .lblnota2.text & "<P>SALDO INICIAL</P>"
+                    .LblNota2.Text = .LblNota2.Text & "<P>SALDO INICIAL</P>"
                     error1 = 1
                 End If
                 If IsNumeric(.TxtDepositos.Text) = False Then
-                    .lblnota2.text = .lblnota2.text & "<P>DEPOSITO</P>"
+                    .LblNota2.Text = .LblNota2.Text & "<P>DEPOSITO</P>"
                     error1 = 1
                 End If
                 If IsNumeric(.TxtRetiros.Text) = False Then
-                    .lblnota2.text = .lblnota2.text & "<P>RETIRO</P>"
+                    .LblNota2.Text = .LblNota2.Text & "<P>RETIRO</P>"
                     error1 = 1
                 End If
 
                 If error1 = 1 Then
-                    .lblnota2.text = "DATOS DALTANTES..." & .lblnota2.text
+                    .LblNota2.Text = "DATOS DALTANTES..." & .LblNota2.Text
                 Else
                     Dim newsalin As Double = CDbl(Me.TxtSalIni.Text) + CDbl(Me.TxtDepositos.Text) - CDbl(Me.TxtRetiros.Text)
                     If Val(.TxtQuincena.Text) < 4 Then
@@ -441,7 +441,7 @@ Public Class Nombres
                         .DG1.Visible = True
                         .TxtPagina.Text = "S"
                     Else
-                        .LblNota.text = "NO EXISTEN COINCIDENCIAS"
+                        .LblNota.Text = "NO EXISTEN COINCIDENCIAS"
                         .DG1.Visible = False
                     End If
                 End If
@@ -631,10 +631,10 @@ Public Class Nombres
                 .LblNota.Text = ""
                 .LblNota2.Text = ""
                 If .TxtNombreNIP.Text.Trim = "" Then
-                    .lblnota.text = "INGRESE EL NOMBRE DEL AHORRADOR"
+                    .LblNota.Text = "INGRESE EL NOMBRE DEL AHORRADOR"
                 Else
                     If .TxtNewNIP.Text.Trim = "" Then
-                        .lblnota.text = "INGRESE EL NUEVO NIP"
+                        .LblNota.Text = "INGRESE EL NUEVO NIP"
                     Else
                         Dim update As Integer = 0
 
@@ -765,8 +765,8 @@ Public Class Nombres
         With Me
             Try
                 .LblError.Text = ""
-                .lblnota.text = ""
-                .lblnota2.text = ""
+                .LblNota.Text = ""
+                .LblNota2.Text = ""
                 .SCAhorro.Open()
                 .DG1.SelectedIndex = -1
                 .DG1.CurrentPageIndex = e.NewPageIndex
@@ -787,7 +787,7 @@ Public Class Nombres
                 .DG1.DataBind()
                 .SCAhorro.Close()
             Catch ex As Exception
-                .LblError.text = ex.ToString
+                .LblError.Text = ex.ToString
             Finally
                 .SCAhorro.Close()
             End Try
