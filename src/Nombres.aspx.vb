@@ -222,7 +222,7 @@ Public Class Nombres
                 .DGMovimientos.DataBind()
 
                 .LblNombre.Visible = True
-                .LblNombre.Text = .DG1.SelectedItem.Cells(1).Text.ToString
+                .LblNombre.Text = .DG1.SelectedItem.Cells(1).Text
 
                 'Carga la siguiente quincena
                 If .DGMovimientos.Items.Count > 0 Then
@@ -290,7 +290,7 @@ Public Class Nombres
                     Else
                         .TxtInteres.Text = CDbl(.TxtSalIni.Text) / 100 * 6.5 / 360 * 14
                     End If
-                    .TxtSalFin.Text = CDbl(Val(newsalin)) + CDbl(Val(Me.TxtInteres.Text))
+                    .TxtSalFin.Text = newsalin + Val(Me.TxtInteres.Text)
                     .TxtInteres.Text = Format(Val(.TxtInteres.Text), "C")
                     .TxtSalFin.Text = Format(Val(.TxtSalFin.Text), "C")
                 End If
@@ -468,9 +468,9 @@ Public Class Nombres
                 .TxtSalFin.Text = Format(CDbl(0), "C")
                 .PnlDatos.Visible = False
                 'OBTENER NOMBRE SELECCIONADO
-                .LblPeriodoTit.Text = CStr(.DGPeriodo.SelectedItem.Cells(1).Text)
-                .TxtQuincena.Text = CStr(.DGPeriodo.SelectedItem.Cells(2).Text)
-                QUINCENA = CDbl(Val(.TxtQuincena.Text)) - 1
+                .LblPeriodoTit.Text = .DGPeriodo.SelectedItem.Cells(1).Text
+                .TxtQuincena.Text = .DGPeriodo.SelectedItem.Cells(2).Text
+                QUINCENA = Val(.TxtQuincena.Text) - 1
                 If QUINCENA = 0 Then
                     QUINCENA = 1
                 End If
@@ -492,7 +492,7 @@ Public Class Nombres
                         .SCMAhorro.Parameters.Add("@QUIN", SqlDbType.Int).Value = QUINCENA
                         .SCMAhorro.Parameters.Add("@CTA", SqlDbType.Int).Value = Val(.TxtNoCuenta.Text)
                         .TxtSalIni.Text = .SCMAhorro.ExecuteScalar
-                        .TxtSalIni.Text = Format(CDbl(Val(.TxtSalIni.Text)), "C")
+                        .TxtSalIni.Text = Format(Val(.TxtSalIni.Text), "C")
                     Else
                         .TxtSalIni.Text = Format(CDbl(0), "C")
                     End If
@@ -803,22 +803,18 @@ Public Class Nombres
     End Sub
 
     Private Sub DGMovimientos_DeleteCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles DGMovimientos.DeleteCommand
-        Dim Elimino As Integer = 0
         Dim Elimino2 As Integer = 0
-        Dim sel As Integer = 0
         Dim quin As Integer = 0
 
         With Me
             Try
-                sel = e.Item.ItemIndex
-                Elimino = sel
                 .SCAhorro.Open()
                 If Elimino2 <= 0 Then
                     .SCMAhorro.CommandText = ""
                     .SCMAhorro.Parameters.Clear()
                     .SCMAhorro.CommandText = "DELETE MOVIMIENTOS WHERE CUENTA = @Cuenta AND QUINCENA = @Quin"
                     .SCMAhorro.Parameters.Add("@Cuenta", SqlDbType.Int).Value = Val(.TxtNoCuenta.Text)
-                    .SCMAhorro.Parameters.Add("@Quin", SqlDbType.Int).Value = Val(.DGMovimientos.Items(sel).Cells(0).Text)
+                    .SCMAhorro.Parameters.Add("@Quin", SqlDbType.Int).Value = Val(.DGMovimientos.Items(e.Item.ItemIndex).Cells(0).Text)
                     Elimino2 = .SCMAhorro.ExecuteNonQuery
                 End If
 
