@@ -261,7 +261,7 @@ Public Class Nombres
     End Sub
 
     Private Sub TxtDepositos_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TxtDepositos.TextChanged
-        Dim error1 As Integer = 0
+        Dim errores As Integer = 0
 
         With Me
             Try
@@ -270,18 +270,18 @@ Public Class Nombres
                 .LblNota2.Text = ""
                 If IsNumeric(.TxtSalIni.Text) = False Then
                     .LblNota2.Text = .LblNota2.Text & "<P>SALDO INICIAL</P>"
-                    error1 = 1
+                    errores = 1
                 End If
                 If IsNumeric(.TxtDepositos.Text) = False Then
                     .LblNota2.Text = .LblNota2.Text & "<P>DEPOSITO</P>"
-                    error1 = 1
+                    errores = 1
                 End If
                 If IsNumeric(.TxtRetiros.Text) = False Then
                     .LblNota2.Text = .LblNota2.Text & "<P>RETIRO</P>"
-                    error1 = 1
+                    errores = 1
                 End If
 
-                If error1 = 1 Then
+                If errores = 1 Then
                     .LblNota2.Text = "DATOS DALTANTES..." & .LblNota2.Text
                 Else
                     Dim newsalin As Double = CDbl(Me.TxtSalIni.Text) + CDbl(Me.TxtDepositos.Text) - CDbl(Me.TxtRetiros.Text)
@@ -476,7 +476,7 @@ Public Class Nombres
                 End If
 
                 If QUINCENA >= 1 Then
-                    Dim quin As Integer = 0
+                    Dim existe As Integer = 0
 
                     .SCAhorro.Open()
                     .SCMAhorro.CommandText = ""
@@ -484,8 +484,8 @@ Public Class Nombres
                     .SCMAhorro.CommandText = "SELECT COUNT(CUENTA) FROM MOVIMIENTOS WHERE QUINCENA = @Quincena AND Cuenta = @Cuenta"
                     .SCMAhorro.Parameters.Add("@Cuenta", SqlDbType.Int).Value = Val(.TxtNoCuenta.Text)
                     .SCMAhorro.Parameters.Add("@Quincena", SqlDbType.Int).Value = QUINCENA
-                    quin = .SCMAhorro.ExecuteScalar
-                    If quin > 0 Then
+                    existe = .SCMAhorro.ExecuteScalar
+                    If existe > 0 Then
                         .SCMAhorro.CommandText = ""
                         .SCMAhorro.Parameters.Clear()
                         .SCMAhorro.CommandText = "SELECT IMP_FIN FROM MOVIMIENTOS WHERE QUINCENA=@QUIN AND CUENTA=@CTA"
@@ -513,7 +513,7 @@ Public Class Nombres
     Private Sub ICmdNuevo_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles ICmdNuevo.Click
         With Me
             Try
-                Dim row1 As Integer = 0
+                Dim existe As Integer = 0
                 .LblError.Text = ""
                 .LblNota.Text = ""
                 .LblNota2.Text = ""
@@ -531,8 +531,8 @@ Public Class Nombres
                 .SCMAhorro.CommandText = ""
                 .SCMAhorro.Parameters.Clear()
                 .SCMAhorro.CommandText = "SELECT COUNT(CUENTA) FROM NOMBRES"
-                row1 = .SCMAhorro.ExecuteScalar
-                If row1 > 0 Then
+                existe = .SCMAhorro.ExecuteScalar
+                If existe > 0 Then
                     Dim cta As Integer = 0
                     .SCMAhorro.CommandText = ""
                     .SCMAhorro.Parameters.Clear()
@@ -803,19 +803,19 @@ Public Class Nombres
     End Sub
 
     Private Sub DGMovimientos_DeleteCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles DGMovimientos.DeleteCommand
-        Dim Elimino2 As Integer = 0
+        Dim Elimino As Integer = 0
         Dim quin As Integer = 0
 
         With Me
             Try
                 .SCAhorro.Open()
-                If Elimino2 <= 0 Then
+                If Elimino <= 0 Then
                     .SCMAhorro.CommandText = ""
                     .SCMAhorro.Parameters.Clear()
                     .SCMAhorro.CommandText = "DELETE MOVIMIENTOS WHERE CUENTA = @Cuenta AND QUINCENA = @Quin"
                     .SCMAhorro.Parameters.Add("@Cuenta", SqlDbType.Int).Value = Val(.TxtNoCuenta.Text)
                     .SCMAhorro.Parameters.Add("@Quin", SqlDbType.Int).Value = Val(.DGMovimientos.Items(e.Item.ItemIndex).Cells(0).Text)
-                    Elimino2 = .SCMAhorro.ExecuteNonQuery
+                    Elimino = .SCMAhorro.ExecuteNonQuery
                 End If
 
                 .DsMovAdmin1.Clear()
