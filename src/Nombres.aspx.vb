@@ -814,7 +814,7 @@ Public Class Nombres
                     .SCMAhorro.Parameters.Clear()
                     .SCMAhorro.CommandText = "DELETE MOVIMIENTOS WHERE CUENTA = @Cuenta AND QUINCENA = @Quin"
                     .SCMAhorro.Parameters.Add("@Cuenta", SqlDbType.Int).Value = Val(.TxtNoCuenta.Text)
-                    .SCMAhorro.Parameters.Add("@Quin", SqlDbType.Int).Value = Val(.DGMovimientos.Items(e.Item.ItemIndex).Cells(0).Text)
+                    .SCMAhorro.Parameters.Add("@Quin", SqlDbType.Int).Value = Val(e.Item.Cells(0).Text)
                     Elimino = .SCMAhorro.ExecuteNonQuery
                 End If
 
